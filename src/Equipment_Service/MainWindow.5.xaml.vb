@@ -17,8 +17,8 @@ Partial Public Class MainWindow
 
     Private Sub CheckForSQL()
         Try
-            If My.Settings.SQLDataPath = "" Then SaveSQLConnection()
-            Using SQLConnection = New SqlConnection(My.Settings.SQLDataPath)
+            If Settings1.SQLDataPath = "" Then SaveSQLConnection()
+            Using SQLConnection = New SqlConnection(Settings1.SQLDataPath)
                 SQLConnection.Open()
                 Using cmd = New SqlCommand("Select * from DataBaseVersion")
                     Using da = New SqlDataAdapter()
@@ -27,7 +27,7 @@ Partial Public Class MainWindow
                         Using dt = New DataTable()
                             da.Fill(dt)
                             For Each dr As DataRow In dt.Rows
-                                If My.Settings.SQL_DatabaseVersion > CInt(dr("Version")) AndAlso CInt(dr("Version")) = 1 Then
+                                If Settings1.SQL_DatabaseVersion > CInt(dr("Version")) AndAlso CInt(dr("Version")) = 1 Then
                                     Update_SQL_To_Version_2()
                                 End If
                             Next
@@ -53,7 +53,7 @@ Partial Public Class MainWindow
                 Using TextWriter As New StreamWriter(IO.Path.Combine(HSCommonApplicationDataPath, Convert.ToString(SQLConnectionFile)))
                     TextWriter.Write(TripleDESEncrypt("Data Source=" & NewSQLConnection.tbDataSource.Text & ";Network Library=DBMSSOCN;Initial Catalog=EquipmentService;User ID=" & NewSQLConnection.tbUserID.Text & ";Password=" & NewSQLConnection.tbPassword.Password & ";", EncryptKey))
                 End Using
-                My.Settings.SQLDataPath = "Data Source=" & NewSQLConnection.tbDataSource.Text & ";Network Library=DBMSSOCN;Initial Catalog=EquipmentService;User ID=" & NewSQLConnection.tbUserID.Text & ";Password=" & NewSQLConnection.tbPassword.Password & ";"
+                Settings1.SQLDataPath = "Data Source=" & NewSQLConnection.tbDataSource.Text & ";Network Library=DBMSSOCN;Initial Catalog=EquipmentService;User ID=" & NewSQLConnection.tbUserID.Text & ";Password=" & NewSQLConnection.tbPassword.Password & ";"
             End If
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical)
@@ -62,7 +62,7 @@ Partial Public Class MainWindow
 
     Private Sub Update_SQL_To_Version_2()
         Try
-            Using SQLConnection = New SqlConnection(My.Settings.SQLDataPath)
+            Using SQLConnection = New SqlConnection(Settings1.SQLDataPath)
                 SQLConnection.Open()
 
                 Dim Str2 = "Create Table Employees(ID int IDENTITY(1, 1) PRIMARY KEY,Employee_Name Varchar(100),JobTitle Varchar(100))"
