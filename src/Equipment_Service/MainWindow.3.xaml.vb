@@ -46,28 +46,28 @@ Partial Public Class MainWindow
                                 ' This selects the item whose first column equals the stored
                                 ' value. With no match the previous selection stays, and with
                                 ' several matches the last one wins.
-                                For Each Rw As Data.DataRowView In cbGroup.Items
+                                For Each Rw As System.Data.DataRowView In cbGroup.Items
                                     If Rw(0).ToString = DtRw("Groups").ToString Then
                                         cbGroup.SelectedIndex = I
                                     End If
                                     I += 1
                                 Next
                                 Dim R As Integer = 0
-                                For Each Rw As Data.DataRowView In cbCategor.Items
+                                For Each Rw As System.Data.DataRowView In cbCategor.Items
                                     If Rw(0).ToString = DtRw("Category").ToString Then
                                         cbCategor.SelectedIndex = R
                                     End If
                                     R += 1
                                 Next
                                 Dim Va As Integer = 0
-                                For Each Rw As Data.DataRowView In cbType.Items
+                                For Each Rw As System.Data.DataRowView In cbType.Items
                                     If Rw(0).ToString = DtRw("Type").ToString Then
                                         cbType.SelectedIndex = Va
                                     End If
                                     Va += 1
                                 Next
                                 Dim O As Integer = 0
-                                For Each Rw As Data.DataRowView In cbStatus.Items
+                                For Each Rw As System.Data.DataRowView In cbStatus.Items
                                     If Rw(0).ToString = DtRw("Status").ToString Then
                                         cbStatus.SelectedIndex = O
                                     End If
@@ -78,7 +78,7 @@ Partial Public Class MainWindow
                                 tbYear.Text = DtRw("Year").ToString
                                 tbSerial_VIN.Text = DtRw("Serial_VIN_Number").ToString
                                 Dim F As Integer = 0
-                                For Each Rw As Data.DataRowView In cbFuel.Items
+                                For Each Rw As System.Data.DataRowView In cbFuel.Items
                                     If Rw(0).ToString = DtRw("Fuel").ToString Then
                                         cbFuel.SelectedIndex = F
                                     End If

@@ -22,7 +22,5 @@ Namespace Equipment_Service
 Partial Public Class MainWindow
     Inherits DevExpress.Xpf.Core.ThemedWindow
 
-    Private _contentLoaded As Boolean
-
 End Class
 End Namespace
