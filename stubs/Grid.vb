@@ -201,7 +201,6 @@ Namespace DevExpress.Xpf.Grid
     Public Class TableView
         Inherits DataGrid
 
-        Private Owner As GridControl
         Private NewRowPosition As NewItemRowPosition
 
         Public Sub New()
@@ -235,20 +234,18 @@ Namespace DevExpress.Xpf.Grid
         End Property
 
         Friend Property Grid As GridControl
-            Get
-                Return Owner
-            End Get
-            Set(value As GridControl)
-                Owner = value
-                If RowCellMenuCustomizations.Count > 0 Then
-                    ContextMenu = New ContextMenu With {.ItemsSource = RowCellMenuCustomizations}
-                    For Each Item In RowCellMenuCustomizations.OfType(Of Primitives.ButtonBase)()
-                        Item.DataContext = value
-                        AddHandler Item.Click, Sub() ContextMenu.IsOpen = False
-                    Next
-                End If
-            End Set
-        End Property
+
+        ''' <summary>
+        ''' Made once the view is loaded, since XAML hands the view to its grid before filling it.
+        ''' </summary>
+        Private Sub ShowRowCellMenu(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+            If ContextMenu IsNot Nothing OrElse RowCellMenuCustomizations.Count = 0 Then Return
+            ContextMenu = New ContextMenu With {.ItemsSource = RowCellMenuCustomizations}
+            For Each Item In RowCellMenuCustomizations.OfType(Of Primitives.ButtonBase)()
+                Item.DataContext = Grid
+                AddHandler Item.Click, Sub() ContextMenu.IsOpen = False
+            Next
+        End Sub
 
         ''' <summary>Focus leaving the grid, as for a click on Save, commits the row being edited.</summary>
         Protected Overrides Sub OnLostKeyboardFocus(e As KeyboardFocusChangedEventArgs)
