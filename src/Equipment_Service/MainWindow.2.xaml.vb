@@ -229,7 +229,12 @@ Partial Public Class MainWindow
                             newConn.Parameters.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = lbID1.Content
                         End If
 
-                        newConn.ExecuteNonQuery()
+                        ' An update whose number and ID match no row writes nothing. The form then
+                        ' keeps its values instead of being cleared as if they were saved.
+                        If newConn.ExecuteNonQuery() = 0 Then
+                            MsgBox("No equipment item matches this number and ID. Nothing was saved.", MsgBoxStyle.Exclamation)
+                            Exit Sub
+                        End If
 
                     End Using
 
@@ -244,7 +249,10 @@ Partial Public Class MainWindow
                     Using newConn = New SqlCommand(sqlQuery, conn)
                         newConn.Parameters.Add(New SqlParameter("@EquipmentNumber", SqlDbType.Int)).Value = tbEQ_Number.Text
                         newConn.Parameters.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = lbID1.Content
-                        newConn.ExecuteNonQuery()
+                        If newConn.ExecuteNonQuery() = 0 Then
+                            MsgBox("No equipment item matches this number and ID. Nothing was deleted.", MsgBoxStyle.Exclamation)
+                            Exit Sub
+                        End If
                     End Using
 
                 End If
