@@ -334,19 +334,20 @@ Partial Public Class MainWindow
                 End Using
             End If
 
-            ' These three statements run on one connection with no transaction. If a later one
-            ' throws, the earlier ones stay written and the form keeps its entries, because the
-            ' reset below is skipped.
+            ' These three statements run on one connection in one transaction. If a later one
+            ' throws, Commit is never reached, closing the connection rolls the earlier ones back,
+            ' and the form keeps its entries, because the reset below is skipped.
             Using SQLCnx As New SqlConnection(SQLDataPath)
                 ' ExecuteNonQuery needs an open connection. Fill does not, because it opens and
                 ' closes a closed connection itself.
                 SQLCnx.Open()
+                Dim SQLTrn As SqlTransaction = SQLCnx.BeginTransaction()
                 Dim CmdTxt As String = ""
                 CmdTxt = "UPDATE EquipmentList SET Last_Service_Miles = @Last_Service_Miles,
                                                    Last_Trans_Service_Miles = @Last_Trans_Service_Miles,
                                                    Last_Service_Date = @Last_Service_Date
                                                    where Status='Active' and EquipmentNumber = @EquipmentNumber and ID = @ID"
-                Using SQLCmd As New SqlCommand(CmdTxt, SQLCnx)
+                Using SQLCmd As New SqlCommand(CmdTxt, SQLCnx, SQLTrn)
                     SQLCmd.Parameters.AddWithValue("@EquipmentNumber", cbEQ1_List.SelectedValue.ToString)
                     SQLCmd.Parameters.AddWithValue("@ID", CStr(lbID2.Content))
                     ' CInt throws on empty or non-numeric text. That happens before
@@ -360,10 +361,10 @@ Partial Public Class MainWindow
                 End Using
                 Dim StrService As String = ""
                 StrService = "INSERT INTO ServiceLog (EquipmentNumber, Category, Groups, Current_Miles, Fuel, FuelType, Last_Service_Miles, Last_Trans_Service_Miles, Last_Service_Date, Notes, Service_Hours, Serviced_By, DateStamp)VALUES (@EquipmentNumber,@Category,@Groups,@Current_Miles,@Fuel,@FuelType,@Last_Service_Miles,@Last_Trans_Service_Miles,@Last_Service_Date,@Notes,@Service_Hours,@Serviced_By,@DateStamp)"
-                Using SQLCmd As New SqlCommand(StrService, SQLCnx)
+                Using SQLCmd As New SqlCommand(StrService, SQLCnx, SQLTrn)
                     ' The string is converted to int only when the command runs. A non-numeric
-                    ' equipment number fails here, after the EquipmentList update above has
-                    ' already been written.
+                    ' equipment number fails here, and the EquipmentList update above is rolled
+                    ' back with the transaction.
                     SQLCmd.Parameters.Add(New SqlParameter("@EquipmentNumber", SqlDbType.Int)).Value = cbEQ1_List.SelectedValue.ToString
                     SQLCmd.Parameters.Add(New SqlParameter("@Category", SqlDbType.VarChar)).Value = tbCategoryServiceLog.Text
                     SQLCmd.Parameters.Add(New SqlParameter("@Groups", SqlDbType.VarChar)).Value = tbGroupsServiceLog.Text
@@ -389,11 +390,12 @@ Partial Public Class MainWindow
                 ' the new mileage, whatever its ID.
                 CmdTxtCurrentMiles = "UPDATE EquipmentList SET Current_Miles = @Current_Miles
                                                    where Status='Active' and EquipmentNumber = @EquipmentNumber"
-                Using SQLCmdCurrentMiles As New SqlCommand(CmdTxtCurrentMiles, SQLCnx)
+                Using SQLCmdCurrentMiles As New SqlCommand(CmdTxtCurrentMiles, SQLCnx, SQLTrn)
                     SQLCmdCurrentMiles.Parameters.AddWithValue("@EquipmentNumber", cbEQ1_List.SelectedValue.ToString)
                     SQLCmdCurrentMiles.Parameters.Add(New SqlParameter("@Current_Miles", SqlDbType.Int)).Value = CInt(tbASCurrentMiles.Text)
                     SQLCmdCurrentMiles.ExecuteNonQuery()
                 End Using
+                SQLTrn.Commit()
             End Using
             ' This reset runs only after all three statements succeed.
             tbASCurrentMiles.Text = "0"
