@@ -221,7 +221,7 @@ Partial Public Class MainWindow
                         newConn.Parameters.Add(New SqlParameter("@Last_Service_Date", SqlDbType.Date)).Value = tbLast_Service_Date.DateTime.Date
                         ' The Date column is stamped with the day of this save on both insert and
                         ' update.
-                        newConn.Parameters.Add(New SqlParameter("@Date", SqlDbType.Date)).Value = Format(Now(), "MM/dd/yyyy")
+                        newConn.Parameters.Add(New SqlParameter("@Date", SqlDbType.Date)).Value = Now.Date
 
                         ' Only the UPDATE text refers to @ID. The INSERT lets the database assign
                         ' the ID.
@@ -329,8 +329,8 @@ Partial Public Class MainWindow
 
         ShowEquipmentForm()
         ' Both date editors default to today each time the form is opened.
-        tbLast_Service_Date.EditValue = Format(Now(), "MM/dd/yyyy")
-        tbPurchaseDate.EditValue = Format(Now(), "MM/dd/yyyy")
+        tbLast_Service_Date.EditValue = Now.Date
+        tbPurchaseDate.EditValue = Now.Date
 
     End Sub
 

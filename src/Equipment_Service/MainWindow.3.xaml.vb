@@ -94,8 +94,8 @@ Partial Public Class MainWindow
                                 tbLast_Trans_Service_Miles.Text = DtRw("Last_Trans_Service_Miles").ToString
                                 ' CDate throws on a NULL date. The exception reaches the handler
                                 ' below, and the remaining fields are left unset.
-                                tbLast_Service_Date.EditValue = Format(CDate(DtRw("Last_Service_Date")), "MM/dd/yyyy")
-                                tbPurchaseDate.EditValue = Format(CDate(DtRw("Purchase_Date")), "MM/dd/yyyy")
+                                tbLast_Service_Date.EditValue = CDate(DtRw("Last_Service_Date"))
+                                tbPurchaseDate.EditValue = CDate(DtRw("Purchase_Date"))
                                 ' The service intervals cancel, so this is (Current - Last) /
                                 ' interval. For example, 52000 current, 49000 last and a 5000
                                 ' interval give 3000 / 5000 = 60.00%. A value over 100% means the
@@ -280,7 +280,7 @@ Partial Public Class MainWindow
                                 LastServiceHold = DtRw("Last_Service_Miles").ToString
                                 tbASLast_Trans_Service_Miles.Text = DtRw("Last_Trans_Service_Miles").ToString
                                 LastTransServiceHold = DtRw("Last_Trans_Service_Miles").ToString
-                                tbASLast_Service_Date.EditValue = Format(CDate(DtRw("Last_Service_Date")), "MM/dd/yyyy")
+                                tbASLast_Service_Date.EditValue = CDate(DtRw("Last_Service_Date"))
                                 ' This value is written as FuelType in the ServiceLog insert when
                                 ' saving.
                                 HoldFuelType = DtRw("Fuel").ToString
@@ -356,7 +356,7 @@ Partial Public Class MainWindow
                     SQLCmd.Parameters.Add(New SqlParameter("@Last_Trans_Service_Miles", SqlDbType.Int)).Value = CInt(tbASLast_Trans_Service_Miles.Text)
                     ' .Date drops the time part, so only the calendar day is stored.
                     SQLCmd.Parameters.Add(New SqlParameter("@Last_Service_Date", SqlDbType.Date)).Value = tbASLast_Service_Date.DateTime.Date
-                    SQLCmd.Parameters.Add(New SqlParameter("@Date", SqlDbType.Date)).Value = Format(Now, "MM/dd/yyyy")
+                    SQLCmd.Parameters.Add(New SqlParameter("@Date", SqlDbType.Date)).Value = Now.Date
                     SQLCmd.ExecuteNonQuery()
                 End Using
                 Dim StrService As String = ""
@@ -382,7 +382,7 @@ Partial Public Class MainWindow
                     Else
                         SQLCmd.Parameters.Add(New SqlParameter("@Serviced_By", SqlDbType.VarChar)).Value = cbASServicedBy.SelectedValue.ToString
                     End If
-                    SQLCmd.Parameters.Add(New SqlParameter("@DateStamp", SqlDbType.Date)).Value = Format(Now, "MM/dd/yyyy")
+                    SQLCmd.Parameters.Add(New SqlParameter("@DateStamp", SqlDbType.Date)).Value = Now.Date
                     SQLCmd.ExecuteNonQuery()
                 End Using
                 Dim CmdTxtCurrentMiles As String = ""
