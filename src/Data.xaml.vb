@@ -25,6 +25,8 @@ Partial Public Class Data
     Public TableName As String = "EquipmentList"
     Dim myConnection As New SqlConnection(Settings1.SQLDataPath)
     Public CmdString1 As String = "SELECT * FROM EquipmentList order by EquipmentNumber"
+    ''' <summary>The values of the parameters that CmdString1 names.</summary>
+    Public CmdParameters As SqlParameter() = {}
     Dim myCmd As New SqlCommand(CmdString1, myConnection)
     Dim sda As New SqlDataAdapter(myCmd)
     Dim dt As New DataTable(TableName)
@@ -53,6 +55,7 @@ Partial Public Class Data
             ' Each fill builds a new command, adapter and table, so Save and Closing always work
             ' on the ones from the latest fill.
             myCmd = New SqlCommand(CmdString1, myConnection)
+            myCmd.Parameters.AddRange(CmdParameters)
             sda = New SqlDataAdapter(myCmd)
             dt = New DataTable(TableName)
             dt.Clear()

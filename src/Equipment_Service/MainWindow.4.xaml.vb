@@ -41,8 +41,8 @@ Partial Public Class MainWindow
             FuelLogReport.Connection1 = Settings1.SQLDataPath
             ' Both dates default to today. The report's own parameters decide whether the user can
             ' change them before the preview.
-            FuelLogReport.P1_StartDate.Value = Format(Now, "MM/dd/yyyy")
-            FuelLogReport.P1_EndDate.Value = Format(Now, "MM/dd/yyyy")
+            FuelLogReport.P1_StartDate.Value = Now.Date
+            FuelLogReport.P1_EndDate.Value = Now.Date
             ' Open connection.'
             Using connection As New SqlConnection(Settings1.SQLDataPath)
                 ' Create new SqlCommand object.'
@@ -154,8 +154,8 @@ Partial Public Class MainWindow
         Try
             Dim ServiceLog As New ServiceLog
             ServiceLog.Connection1 = Settings1.SQLDataPath
-            ServiceLog.P1_StartDate.Value = Format(Now, "MM/dd/yyyy")
-            ServiceLog.P1_EndDate.Value = Format(Now, "MM/dd/yyyy")
+            ServiceLog.P1_StartDate.Value = Now.Date
+            ServiceLog.P1_EndDate.Value = Now.Date
             ' Open connection.'
             Using connection As New SqlConnection(Settings1.SQLDataPath)
                 ' Create new SqlCommand object.'
@@ -190,8 +190,8 @@ Partial Public Class MainWindow
         Try
             Dim ServiceLog As New ServiceLog
             ServiceLog.Connection1 = Settings1.SQLDataPath
-            ServiceLog.P1_StartDate.Value = Format(Now, "MM/dd/yyyy")
-            ServiceLog.P1_EndDate.Value = Format(Now, "MM/dd/yyyy")
+            ServiceLog.P1_StartDate.Value = Now.Date
+            ServiceLog.P1_EndDate.Value = Now.Date
             ' Start and end are the same number, so the log covers this one item only. Non-numeric
             ' text throws here and is reported by the Catch.
             ServiceLog.P_EQNumber.Value = CInt(tbEQ_Number.Text)
@@ -427,11 +427,13 @@ Partial Public Class MainWindow
         Dim DateRangeWindow As New DateRangeWindow
         ' Both dates default to today, so the editor opens on today's entries unless the range is
         ' changed.
-        DateRangeWindow.tbStartDate.EditValue = Format(Now, "MM/dd/yyyy")
-        DateRangeWindow.tbEndDate.EditValue = Format(Now, "MM/dd/yyyy")
+        DateRangeWindow.tbStartDate.EditValue = Now.Date
+        DateRangeWindow.tbEndDate.EditValue = Now.Date
         If DateRangeWindow.ShowDialog = True Then
-            CmdString1 = "SELECT * FROM ServiceLog where DateStamp >=' " & DateRangeWindow.tbStartDate.DateTime.Date & "' and DateStamp <=' " & DateRangeWindow.tbEndDate.DateTime.Date & "' order by EquipmentNumber"
+            CmdString1 = "SELECT * FROM ServiceLog where DateStamp >= @StartDate and DateStamp <= @EndDate order by EquipmentNumber"
             Dim ServiceLogWindow As New Data
+            ServiceLogWindow.CmdParameters = {New SqlParameter("@StartDate", SqlDbType.Date) With {.Value = DateRangeWindow.tbStartDate.DateTime.Date},
+                                              New SqlParameter("@EndDate", SqlDbType.Date) With {.Value = DateRangeWindow.tbEndDate.DateTime.Date}}
             ServiceLogWindow.Title = "Service Log"
             ServiceLogWindow.TableName = "ServiceLog"
             ServiceLogWindow.CmdString1 = CmdString1
