@@ -1,6 +1,5 @@
 ' A plain stand-in for DevExpress WPF v22.2 (not served by any registry): the editors and edit
 ' settings that src/ uses, each built on the nearest WPF control.
-Imports System.Globalization
 Imports System.Windows.Controls
 
 Namespace DevExpress.Xpf.Editors
@@ -30,7 +29,7 @@ Namespace DevExpress.Xpf.Editors
         End Property
     End Class
 
-    ''' <summary>A date picker whose EditValue takes a Date or date text such as "12/16/2026".</summary>
+    ''' <summary>A date picker whose EditValue is its Date, or Nothing.</summary>
     Public Class DateEdit
         Inherits DatePicker
 
@@ -39,11 +38,7 @@ Namespace DevExpress.Xpf.Editors
                 Return SelectedDate
             End Get
             Set(value As Object)
-                If value Is Nothing OrElse TypeOf value Is Date Then
-                    SelectedDate = CType(value, Date?)
-                Else
-                    SelectedDate = Date.ParseExact(value.ToString, "MM/dd/yyyy", CultureInfo.CurrentCulture)
-                End If
+                SelectedDate = CType(value, Date?)
             End Set
         End Property
 
