@@ -43,11 +43,11 @@ Public Class SQL_Connection
             '-- Master database connection
             Dim masterDatabase As String = tbMasterDB.Text
             ' The new database does not exist yet, so creation runs on the database named in the
-            ' Master Database field. DBMSSOCN selects the TCP/IP network library.
-            Using masterCon As New SqlConnection("Data Source=" & tbDataSource.Text & ";Network Library=DBMSSOCN;" _
-                                              & "Initial Catalog=" & masterDatabase & ";" _
-                                              & "User ID=" & tbUserID.Text & ";" _
-                                              & "Password=" & tbPassword.Password & ";")
+            ' Master Database field. DBMSSOCN selects the TCP/IP network library. The builder
+            ' quotes each field, so a semicolon or equals sign in one stays part of its value.
+            Dim Builder As New SqlConnectionStringBuilder With {.DataSource = tbDataSource.Text, .NetworkLibrary = "DBMSSOCN",
+                .InitialCatalog = masterDatabase, .UserID = tbUserID.Text, .Password = tbPassword.Password}
+            Using masterCon As New SqlConnection(Builder.ConnectionString)
                 masterCon.Open()
                 ' The database name is fixed. If a database with this name already exists, this
                 ' throws, and no table is created.
@@ -59,10 +59,8 @@ Public Class SQL_Connection
             ' A second connection with Initial Catalog set to the new database, so the tables land
             ' there and not in the master database. It is opened only after the first connection
             ' has been disposed.
-            Using equipmentCon As New SqlConnection("Data Source=" & tbDataSource.Text & ";Network Library=DBMSSOCN;" _
-                                              & "Initial Catalog=EquipmentService;" _
-                                              & "User ID=" & tbUserID.Text & ";" _
-                                              & "Password=" & tbPassword.Password & ";")
+            Builder.InitialCatalog = "EquipmentService"
+            Using equipmentCon As New SqlConnection(Builder.ConnectionString)
                 equipmentCon.Open()
 
                 ' One batch of Create Table statements, run in order. There are no foreign keys:
@@ -281,20 +279,22 @@ Public Class SQL_Connection
     ''' </summary>
     Public Sub DeleteSQLDB()
 
-        Dim conn As New SqlConnection(SQLDataPath)
+        Using conn As New SqlConnection(SQLDataPath)
 
-        ' SQLDataPath starts as an empty string, and an empty connection string makes Open throw.
-        conn.Open()
+            ' SQLDataPath starts as an empty string, and an empty connection string makes Open throw.
+            conn.Open()
 
-        Dim cmd As New SqlCommand("Drop Database EquipmentService", conn) With {
-            .CommandType = CommandType.Text
-        }
+            Using cmd As New SqlCommand("Drop Database EquipmentService", conn) With {
+                .CommandType = CommandType.Text
+            }
 
-        ' SQL Server refuses to drop a database that is in use. This includes the case where it is
-        ' this connection's current database, so SQLDataPath must point at a different database.
-        cmd.ExecuteNonQuery()
+                ' SQL Server refuses to drop a database that is in use. This includes the case where it is
+                ' this connection's current database, so SQLDataPath must point at a different database.
+                cmd.ExecuteNonQuery()
 
-        cmd.Connection.Close()
+                cmd.Connection.Close()
+            End Using
+        End Using
 
     End Sub
 
