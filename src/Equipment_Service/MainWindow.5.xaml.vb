@@ -38,6 +38,7 @@ Partial Public Class MainWindow
         Catch ex As Exception
             If MessageBox.Show($"The SQL Database could not be found.{vbNewLine}{vbNewLine}Would you like to change your SQL connection settings?", "SQL Database", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                 SaveSQLConnection()
+                CheckForSQL()
             Else
                 End
             End If
@@ -50,10 +51,12 @@ Partial Public Class MainWindow
             ThemeManager.SetThemeName(NewSQLConnection, My.Settings.Theme)
             NewSQLConnection.tbDataSource.Focus()
             If NewSQLConnection.ShowDialog = True Then
+                Dim Builder As New SqlConnectionStringBuilder With {.DataSource = NewSQLConnection.tbDataSource.Text, .NetworkLibrary = "DBMSSOCN",
+                    .InitialCatalog = "EquipmentService", .UserID = NewSQLConnection.tbUserID.Text, .Password = NewSQLConnection.tbPassword.Password}
                 Using TextWriter As New StreamWriter(IO.Path.Combine(HSCommonApplicationDataPath, Convert.ToString(SQLConnectionFile)))
-                    TextWriter.Write(TripleDESEncrypt("Data Source=" & NewSQLConnection.tbDataSource.Text & ";Network Library=DBMSSOCN;Initial Catalog=EquipmentService;User ID=" & NewSQLConnection.tbUserID.Text & ";Password=" & NewSQLConnection.tbPassword.Password & ";", EncryptKey))
+                    TextWriter.Write(TripleDESEncrypt(Builder.ConnectionString, EncryptKey))
                 End Using
-                Settings1.SQLDataPath = "Data Source=" & NewSQLConnection.tbDataSource.Text & ";Network Library=DBMSSOCN;Initial Catalog=EquipmentService;User ID=" & NewSQLConnection.tbUserID.Text & ";Password=" & NewSQLConnection.tbPassword.Password & ";"
+                Settings1.SQLDataPath = Builder.ConnectionString
             End If
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical)
