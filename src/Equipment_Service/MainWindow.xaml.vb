@@ -146,6 +146,7 @@ Partial Public Class MainWindow
                             EnableView()
                         Else
                             MsgBox("Invalid User Name/Password.", MsgBoxStyle.Information)
+                            Connection1.Close()
                             Login()
                         End If
 
