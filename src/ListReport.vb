@@ -49,19 +49,19 @@ Public MustInherit Class ListReport
 End Class
 
 ''' <summary>
-''' A report of the EquipmentList rows that Quert1, the whole SELECT that its caller builds, reads.
+''' A report of the EquipmentList rows that Query1, the whole SELECT that its caller builds, reads.
 ''' </summary>
 Public MustInherit Class QueryReport
     Inherits ListReport
 
-    Public Quert1 As String = ""
+    Public Query1 As String = ""
 
     Protected Sub New(ParamArray Columns As String())
         MyBase.New(Columns)
     End Sub
 
     Protected Overrides Function ReadCommand(Connection As SqlConnection) As SqlCommand
-        Return New SqlCommand(Quert1, Connection)
+        Return New SqlCommand(Query1, Connection)
     End Function
 End Class
 

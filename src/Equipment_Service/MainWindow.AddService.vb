@@ -53,9 +53,9 @@ Partial Public Class MainWindow
                                     I += 1
                                 Next
                                 Dim R As Integer = 0
-                                For Each Rw As System.Data.DataRowView In cbCategor.Items
+                                For Each Rw As System.Data.DataRowView In cbCategory.Items
                                     If Rw(0).ToString = DtRw("Category").ToString Then
-                                        cbCategor.SelectedIndex = R
+                                        cbCategory.SelectedIndex = R
                                     End If
                                     R += 1
                                 Next

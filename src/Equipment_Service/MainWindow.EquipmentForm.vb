@@ -159,7 +159,7 @@ Partial Public Class MainWindow
                         newConn.Parameters.Add(New SqlParameter("@EquipmentNumber", SqlDbType.Int)).Value = CInt(tbEQ_Number.Text)
                         newConn.Parameters.Add(New SqlParameter("@Description", SqlDbType.VarChar)).Value = tbDescription.Text
                         newConn.Parameters.Add(New SqlParameter("@Groups", SqlDbType.VarChar)).Value = cbGroup.SelectedValue
-                        newConn.Parameters.Add(New SqlParameter("@Category", SqlDbType.VarChar)).Value = cbCategor.SelectedValue
+                        newConn.Parameters.Add(New SqlParameter("@Category", SqlDbType.VarChar)).Value = cbCategory.SelectedValue
                         newConn.Parameters.Add(New SqlParameter("@Type", SqlDbType.VarChar)).Value = cbType.SelectedValue
                         newConn.Parameters.Add(New SqlParameter("@Status", SqlDbType.VarChar)).Value = cbStatus.SelectedValue
                         newConn.Parameters.Add(New SqlParameter("@Manufacturer", SqlDbType.VarChar)).Value = tbManufacturer.Text
@@ -305,7 +305,7 @@ Partial Public Class MainWindow
             cbGroup.SelectedIndex = -1
             cbType.SelectedIndex = -1
             cbStatus.SelectedIndex = -1
-            cbCategor.SelectedIndex = -1
+            cbCategory.SelectedIndex = -1
             cbFuel.SelectedIndex = -1
             cbEQID1_List.SelectedIndex = -1
             ' All three modes are cleared, so the next save is refused until Add New, Update or
@@ -403,9 +403,9 @@ Partial Public Class MainWindow
                         adapter.SelectCommand = command
                         Using table As New DataTable
                             adapter.Fill(table)
-                            cbCategor.ItemsSource = table.DefaultView
-                            cbCategor.DisplayMemberPath = "Name"
-                            cbCategor.SelectedValuePath = "Name"
+                            cbCategory.ItemsSource = table.DefaultView
+                            cbCategory.DisplayMemberPath = "Name"
+                            cbCategory.SelectedValuePath = "Name"
                         End Using
                     End Using
                 End Using

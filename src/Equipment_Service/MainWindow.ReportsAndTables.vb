@@ -122,23 +122,23 @@ Partial Public Class MainWindow
                 If DropDownListW.cbGroupsList.SelectedIndex = 0 Then
                     ' Single quotes in the status text are doubled, so a quote in the value stays
                     ' inside the SQL string literal.
-                    Report.Quert1 = "Select * from EquipmentList where Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 ElseIf DropDownListW.cbGroupsList.SelectedIndex = 1 Then
                     ' The percent columns are fractions of the interval, so 1.0 is 100 percent and
                     ' 0.9 is 90 percent. A row is included when any one of mileage, transmission
                     ' or day progress is over the threshold. For example, TransPercent 1.05 alone
                     ' puts a row in Past Due.
-                    Report.Quert1 = "Select * from EquipmentList where (EquipmentPercent > 1.0 Or TransPercent > 1.0 Or DayPercent > 1.0) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where (EquipmentPercent > 1.0 Or TransPercent > 1.0 Or DayPercent > 1.0) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 ElseIf DropDownListW.cbGroupsList.SelectedIndex = 2 Then
-                    Report.Quert1 = "Select * from EquipmentList where (EquipmentPercent > 0.9 or TransPercent > 0.9 or DayPercent > 0.9) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where (EquipmentPercent > 0.9 or TransPercent > 0.9 or DayPercent > 0.9) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 ElseIf DropDownListW.cbGroupsList.SelectedIndex = 3 Then
-                    Report.Quert1 = "Select * from EquipmentList where (EquipmentPercent > 0.8 or TransPercent > 0.8 or DayPercent > 0.8) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where (EquipmentPercent > 0.8 or TransPercent > 0.8 or DayPercent > 0.8) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 ElseIf DropDownListW.cbGroupsList.SelectedIndex = 4 Then
-                    Report.Quert1 = "Select * from EquipmentList where (EquipmentPercent > 0.7 or TransPercent > 0.7 or DayPercent > 0.7) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where (EquipmentPercent > 0.7 or TransPercent > 0.7 or DayPercent > 0.7) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 Else
                     ' Any index past the fixed entries is a name read from the Groups table. It is
                     ' matched against the EquipmentList Groups column.
-                    Report.Quert1 = "Select * from EquipmentList where Groups = '" & DropDownListW.cbGroupsList.SelectedValue.ToString.Replace("'", "''") & "' and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where Groups = '" & DropDownListW.cbGroupsList.SelectedValue.ToString.Replace("'", "''") & "' and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 End If
 
                 Dim ReportWindow As New ReportViewer
@@ -224,7 +224,7 @@ Partial Public Class MainWindow
                 ' CInt rejects non-numeric text before the query is built, so only an integer
                 ' reaches the SQL. Invariant culture keeps the number free of locale group
                 ' separators. For example, 1234 stays "1234".
-                Report.Quert1 = "Select * from EquipmentList where EquipmentNumber = " & CInt(tbEQ_Number.Text).ToString(Globalization.CultureInfo.InvariantCulture)
+                Report.Query1 = "Select * from EquipmentList where EquipmentNumber = " & CInt(tbEQ_Number.Text).ToString(Globalization.CultureInfo.InvariantCulture)
                 Dim ReportWindow As New ReportViewer
                 ReportWindow.documentPreview1.DocumentSource = Report
                 Report.CreateDocument()
@@ -270,11 +270,11 @@ Partial Public Class MainWindow
                 If DropDownListW.cbGroupsList.SelectedIndex = -1 Then Exit Sub
                 ' Index 0 ignores groups and filters on status only.
                 If DropDownListW.cbGroupsList.SelectedIndex = 0 Then
-                    Report.Quert1 = "Select * from EquipmentList where Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 ElseIf DropDownListW.cbGroupsList.SelectedIndex = 1 Then
-                    Report.Quert1 = "Select * from EquipmentList where (EquipmentPercent > 1.0 Or TransPercent > 1.0 Or DayPercent > 1.0) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where (EquipmentPercent > 1.0 Or TransPercent > 1.0 Or DayPercent > 1.0) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 Else
-                    Report.Quert1 = "Select * from EquipmentList where Groups = '" & DropDownListW.cbGroupsList.SelectedValue.ToString.Replace("'", "''") & "' and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where Groups = '" & DropDownListW.cbGroupsList.SelectedValue.ToString.Replace("'", "''") & "' and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 End If
 
                 Dim ReportWindow As New ReportViewer
@@ -320,11 +320,11 @@ Partial Public Class MainWindow
                 Report.Connection1 = Settings1.SQLDataPath
                 If DropDownListW.cbGroupsList.SelectedIndex = -1 Then Exit Sub
                 If DropDownListW.cbGroupsList.SelectedIndex = 0 Then
-                    Report.Quert1 = "Select * from EquipmentList where Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 ElseIf DropDownListW.cbGroupsList.SelectedIndex = 1 Then
-                    Report.Quert1 = "Select * from EquipmentList where (EquipmentPercent > 1.0 Or TransPercent > 1.0 Or DayPercent > 1.0) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where (EquipmentPercent > 1.0 Or TransPercent > 1.0 Or DayPercent > 1.0) and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 Else
-                    Report.Quert1 = "Select * from EquipmentList where Groups = '" & DropDownListW.cbGroupsList.SelectedValue.ToString.Replace("'", "''") & "' and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
+                    Report.Query1 = "Select * from EquipmentList where Groups = '" & DropDownListW.cbGroupsList.SelectedValue.ToString.Replace("'", "''") & "' and Status = '" & DropDownListW.cbStatusList.SelectedValue.ToString.Replace("'", "''") & "'"
                 End If
 
                 Dim ReportWindow As New ReportViewer

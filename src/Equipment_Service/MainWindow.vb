@@ -122,9 +122,9 @@ Partial Public Class MainWindow
                         adapter.SelectCommand = command
                         Using table As New DataTable()
                             adapter.Fill(table)
-                            Me.cbCategor.ItemsSource = table.DefaultView
-                            Me.cbCategor.DisplayMemberPath = "Name"
-                            Me.cbCategor.SelectedValuePath = "Name"
+                            Me.cbCategory.ItemsSource = table.DefaultView
+                            Me.cbCategory.DisplayMemberPath = "Name"
+                            Me.cbCategory.SelectedValuePath = "Name"
                         End Using
                     End Using
                 End Using
@@ -372,7 +372,7 @@ Partial Public Class MainWindow
             cbGroup.SelectedIndex = -1
             cbType.SelectedIndex = -1
             cbStatus.SelectedIndex = -1
-            cbCategor.SelectedIndex = -1
+            cbCategory.SelectedIndex = -1
             cbFuel.SelectedIndex = -1
             cbEQID1_List.SelectedIndex = -1
             rbAddNewEquipment.IsChecked = False
