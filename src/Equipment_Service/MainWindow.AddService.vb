@@ -15,7 +15,7 @@ Namespace Equipment_Service
 Partial Public Class MainWindow
     Inherits ThemedWindow
 
-    Private Sub cbEQCategory1_List_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles cbEQID1_List.SelectionChanged
+    Private Sub cbEQID1_List_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles cbEQID1_List.SelectionChanged
 
         Try
             If cbEQID1_List.SelectedIndex = -1 Then
@@ -42,47 +42,47 @@ Partial Public Class MainWindow
                                 tbEQ_Number.SelectAll()
                                 tbEQ_Number.Focus()
                                 tbDescription.Text = DtRw("Description").ToString
-                                Dim I As Integer = 0
+                                Dim GroupIndex As Integer = 0
                                 ' This selects the item whose first column equals the stored
                                 ' value. With no match the previous selection stays, and with
                                 ' several matches the last one wins.
                                 For Each Rw As System.Data.DataRowView In cbGroup.Items
                                     If Rw(0).ToString = DtRw("Groups").ToString Then
-                                        cbGroup.SelectedIndex = I
+                                        cbGroup.SelectedIndex = GroupIndex
                                     End If
-                                    I += 1
+                                    GroupIndex += 1
                                 Next
-                                Dim R As Integer = 0
+                                Dim CategoryIndex As Integer = 0
                                 For Each Rw As System.Data.DataRowView In cbCategory.Items
                                     If Rw(0).ToString = DtRw("Category").ToString Then
-                                        cbCategory.SelectedIndex = R
+                                        cbCategory.SelectedIndex = CategoryIndex
                                     End If
-                                    R += 1
+                                    CategoryIndex += 1
                                 Next
-                                Dim Va As Integer = 0
+                                Dim TypeIndex As Integer = 0
                                 For Each Rw As System.Data.DataRowView In cbType.Items
                                     If Rw(0).ToString = DtRw("Type").ToString Then
-                                        cbType.SelectedIndex = Va
+                                        cbType.SelectedIndex = TypeIndex
                                     End If
-                                    Va += 1
+                                    TypeIndex += 1
                                 Next
-                                Dim O As Integer = 0
+                                Dim StatusIndex As Integer = 0
                                 For Each Rw As System.Data.DataRowView In cbStatus.Items
                                     If Rw(0).ToString = DtRw("Status").ToString Then
-                                        cbStatus.SelectedIndex = O
+                                        cbStatus.SelectedIndex = StatusIndex
                                     End If
-                                    O += 1
+                                    StatusIndex += 1
                                 Next
                                 tbManufacturer.Text = DtRw("Manufacturer").ToString
                                 tbModel.Text = DtRw("Model").ToString
                                 tbYear.Text = DtRw("Year").ToString
                                 tbSerial_VIN.Text = DtRw("Serial_VIN_Number").ToString
-                                Dim F As Integer = 0
+                                Dim FuelIndex As Integer = 0
                                 For Each Rw As System.Data.DataRowView In cbFuel.Items
                                     If Rw(0).ToString = DtRw("Fuel").ToString Then
-                                        cbFuel.SelectedIndex = F
+                                        cbFuel.SelectedIndex = FuelIndex
                                     End If
-                                    F += 1
+                                    FuelIndex += 1
                                 Next
                                 tbLicense.Text = DtRw("License").ToString
                                 tbBillRate.Text = DtRw("Bill_Rate").ToString
@@ -122,16 +122,16 @@ Partial Public Class MainWindow
                                 End If
                                 ' These are the days from now until Last_Service_Date plus
                                 ' Service_Days. The count is negative once that date has passed.
-                                Dim CurrentDate As Double = DateDiff(DateInterval.Day, Now, CDate(DtRw("Last_Service_Date")).AddDays(CDbl(DtRw("Service_Days"))))
+                                Dim DaysUntilDue As Double = DateDiff(DateInterval.Day, Now, CDate(DtRw("Last_Service_Date")).AddDays(CDbl(DtRw("Service_Days"))))
                                 ' This is the share of the day interval already used:
                                 ' (Service_Days - days remaining) / Service_Days. With 90 days and
                                 ' a last service 60 days ago, 30 days remain, so (90 - 30) / 90 =
                                 ' 66.67%. Once the due date has passed, the days remaining go
                                 ' negative and the result exceeds 100%.
-                                Dim NextServiceDate As Double = (DateDiff(DateInterval.Day, DateTime.Now, DateTime.Now.AddDays(CDbl(DtRw("Service_Days")))) - CurrentDate) / CInt(DtRw("Service_Days"))
-                                tbNext90Day.Text = FormatPercent(NextServiceDate, 2)
+                                Dim DayPercent As Double = (DateDiff(DateInterval.Day, DateTime.Now, DateTime.Now.AddDays(CDbl(DtRw("Service_Days")))) - DaysUntilDue) / CInt(DtRw("Service_Days"))
+                                tbNext90Day.Text = FormatPercent(DayPercent, 2)
                                 lb90Day.Content = CStr(DtRw("Service_Days")) + " Day"
-                                If NextServiceDate > 1 Then
+                                If DayPercent > 1 Then
                                     tbNext90Day.Foreground = Brushes.Red
                                 Else
                                     tbNext90Day.Foreground = Brushes.Blue
@@ -317,10 +317,10 @@ Partial Public Class MainWindow
             ' The 3000-row limit applies only when RegKeyUser differs from RegKey. The count comes
             ' from loading the whole ServiceLog table.
             If RegKeyUser <> RegKey Then
-                Using SQLCNx As New SqlConnection(SQLDataPath)
+                Using SQLCnx As New SqlConnection(SQLDataPath)
                     Using SQLCmd As New SqlCommand("Select * from ServiceLog")
                         Using SQLDtA As New SqlDataAdapter
-                            SQLCmd.Connection = SQLCNx
+                            SQLCmd.Connection = SQLCnx
                             SQLDtA.SelectCommand = SQLCmd
                             Using DtTbl As New DataTable()
                                 SQLDtA.Fill(DtTbl)

@@ -68,20 +68,20 @@ Partial Public Class MainWindow
             Using SQLConnection = New SqlConnection(Settings1.SQLDataPath)
                 SQLConnection.Open()
 
-                Dim Str2 = "Create Table Employees(ID int IDENTITY(1, 1) PRIMARY KEY,Employee_Name Varchar(100),JobTitle Varchar(100))"
-                Using cmd = New SqlCommand(Str2, SQLConnection)
+                Dim CreateEmployees = "Create Table Employees(ID int IDENTITY(1, 1) PRIMARY KEY,Employee_Name Varchar(100),JobTitle Varchar(100))"
+                Using cmd = New SqlCommand(CreateEmployees, SQLConnection)
                     cmd.ExecuteNonQuery()
                 End Using
 
-                Dim Str4 = "INSERT INTO Employees (Employee_Name, JobTitle)VALUES (@Employee_Name,@JobTitle)"
-                Using cmd = New SqlCommand(Str4, SQLConnection)
+                Dim InsertEmployee = "INSERT INTO Employees (Employee_Name, JobTitle)VALUES (@Employee_Name,@JobTitle)"
+                Using cmd = New SqlCommand(InsertEmployee, SQLConnection)
                     cmd.Parameters.Add(New SqlParameter("@Employee_Name", SqlDbType.VarChar)).Value = "Employee 1"
                     cmd.Parameters.Add(New SqlParameter("@JobTitle", SqlDbType.VarChar)).Value = "Service Technician"
                     cmd.ExecuteNonQuery()
                 End Using
 
-                Dim Str3 = "UPDATE DataBaseVersion SET Version = @Version"
-                Using cmd = New SqlCommand(Str3, SQLConnection)
+                Dim UpdateVersion = "UPDATE DataBaseVersion SET Version = @Version"
+                Using cmd = New SqlCommand(UpdateVersion, SQLConnection)
                     cmd.Parameters.Add(New SqlParameter("@Version", SqlDbType.Int)).Value = 2
                     cmd.ExecuteNonQuery()
                 End Using

@@ -151,87 +151,87 @@ Partial Public Class MainWindow
 
                 If rbAddNewEquipment.IsChecked = True Or rbUpdateEquipment.IsChecked = True Then
 
-                    Using newConn = New SqlCommand(sqlQuery, conn)
+                    Using newCommand = New SqlCommand(sqlQuery, conn)
 
                         ' All parameters are built before ExecuteNonQuery runs. If CInt fails on
                         ' non-numeric text, it throws here and nothing is written. The Catch then
                         ' shows the error and the form keeps its values for correction.
-                        newConn.Parameters.Add(New SqlParameter("@EquipmentNumber", SqlDbType.Int)).Value = CInt(tbEQ_Number.Text)
-                        newConn.Parameters.Add(New SqlParameter("@Description", SqlDbType.VarChar)).Value = tbDescription.Text
-                        newConn.Parameters.Add(New SqlParameter("@Groups", SqlDbType.VarChar)).Value = cbGroup.SelectedValue
-                        newConn.Parameters.Add(New SqlParameter("@Category", SqlDbType.VarChar)).Value = cbCategory.SelectedValue
-                        newConn.Parameters.Add(New SqlParameter("@Type", SqlDbType.VarChar)).Value = cbType.SelectedValue
-                        newConn.Parameters.Add(New SqlParameter("@Status", SqlDbType.VarChar)).Value = cbStatus.SelectedValue
-                        newConn.Parameters.Add(New SqlParameter("@Manufacturer", SqlDbType.VarChar)).Value = tbManufacturer.Text
-                        newConn.Parameters.Add(New SqlParameter("@Model", SqlDbType.VarChar)).Value = tbModel.Text
+                        newCommand.Parameters.Add(New SqlParameter("@EquipmentNumber", SqlDbType.Int)).Value = CInt(tbEQ_Number.Text)
+                        newCommand.Parameters.Add(New SqlParameter("@Description", SqlDbType.VarChar)).Value = tbDescription.Text
+                        newCommand.Parameters.Add(New SqlParameter("@Groups", SqlDbType.VarChar)).Value = cbGroup.SelectedValue
+                        newCommand.Parameters.Add(New SqlParameter("@Category", SqlDbType.VarChar)).Value = cbCategory.SelectedValue
+                        newCommand.Parameters.Add(New SqlParameter("@Type", SqlDbType.VarChar)).Value = cbType.SelectedValue
+                        newCommand.Parameters.Add(New SqlParameter("@Status", SqlDbType.VarChar)).Value = cbStatus.SelectedValue
+                        newCommand.Parameters.Add(New SqlParameter("@Manufacturer", SqlDbType.VarChar)).Value = tbManufacturer.Text
+                        newCommand.Parameters.Add(New SqlParameter("@Model", SqlDbType.VarChar)).Value = tbModel.Text
 
                         ' An empty year is stored as 0 rather than left out, because the INSERT
                         ' and the UPDATE both list every column.
                         If tbYear.Text = "" Then
-                            newConn.Parameters.Add(New SqlParameter("@Year", SqlDbType.Int)).Value = 0
+                            newCommand.Parameters.Add(New SqlParameter("@Year", SqlDbType.Int)).Value = 0
                         Else
-                            newConn.Parameters.Add(New SqlParameter("@Year", SqlDbType.Int)).Value = tbYear.Text
+                            newCommand.Parameters.Add(New SqlParameter("@Year", SqlDbType.Int)).Value = tbYear.Text
                         End If
 
-                        newConn.Parameters.Add(New SqlParameter("@Serial_VIN_Number", SqlDbType.VarChar)).Value = tbSerial_VIN.Text
-                        newConn.Parameters.Add(New SqlParameter("@Fuel", SqlDbType.VarChar)).Value = cbFuel.SelectedValue
-                        newConn.Parameters.Add(New SqlParameter("@License", SqlDbType.VarChar)).Value = tbLicense.Text
+                        newCommand.Parameters.Add(New SqlParameter("@Serial_VIN_Number", SqlDbType.VarChar)).Value = tbSerial_VIN.Text
+                        newCommand.Parameters.Add(New SqlParameter("@Fuel", SqlDbType.VarChar)).Value = cbFuel.SelectedValue
+                        newCommand.Parameters.Add(New SqlParameter("@License", SqlDbType.VarChar)).Value = tbLicense.Text
                         ' DateTime.Date drops the time part, so only the calendar day is sent.
-                        newConn.Parameters.Add(New SqlParameter("@Purchase_Date", SqlDbType.Date)).Value = tbPurchaseDate.DateTime.Date
-                        newConn.Parameters.Add(New SqlParameter("@Bill_Rate", SqlDbType.VarChar)).Value = tbBillRate.Text
+                        newCommand.Parameters.Add(New SqlParameter("@Purchase_Date", SqlDbType.Date)).Value = tbPurchaseDate.DateTime.Date
+                        newCommand.Parameters.Add(New SqlParameter("@Bill_Rate", SqlDbType.VarChar)).Value = tbBillRate.Text
 
                         ' Each blank mileage or day box is saved as 0, which matches the "0" these
                         ' boxes are reset to after a save.
                         If tbEQ_Service_Miles.Text = "" Then
-                            newConn.Parameters.Add(New SqlParameter("@Equipment_Service_Miles", SqlDbType.Int)).Value = 0
+                            newCommand.Parameters.Add(New SqlParameter("@Equipment_Service_Miles", SqlDbType.Int)).Value = 0
                         Else
-                            newConn.Parameters.Add(New SqlParameter("@Equipment_Service_Miles", SqlDbType.Int)).Value = CInt(tbEQ_Service_Miles.Text)
+                            newCommand.Parameters.Add(New SqlParameter("@Equipment_Service_Miles", SqlDbType.Int)).Value = CInt(tbEQ_Service_Miles.Text)
                         End If
 
                         If tbTrans_Service_Miles.Text = "" Then
-                            newConn.Parameters.Add(New SqlParameter("@Trans_Service_Miles", SqlDbType.Int)).Value = 0
+                            newCommand.Parameters.Add(New SqlParameter("@Trans_Service_Miles", SqlDbType.Int)).Value = 0
                         Else
-                            newConn.Parameters.Add(New SqlParameter("@Trans_Service_Miles", SqlDbType.Int)).Value = CInt(tbTrans_Service_Miles.Text)
+                            newCommand.Parameters.Add(New SqlParameter("@Trans_Service_Miles", SqlDbType.Int)).Value = CInt(tbTrans_Service_Miles.Text)
                         End If
 
                         If tbService_Days.Text = "" Then
-                            newConn.Parameters.Add(New SqlParameter("@Service_Days", SqlDbType.Int)).Value = 0
+                            newCommand.Parameters.Add(New SqlParameter("@Service_Days", SqlDbType.Int)).Value = 0
                         Else
-                            newConn.Parameters.Add(New SqlParameter("@Service_Days", SqlDbType.Int)).Value = CInt(tbService_Days.Text)
+                            newCommand.Parameters.Add(New SqlParameter("@Service_Days", SqlDbType.Int)).Value = CInt(tbService_Days.Text)
                         End If
 
                         If tbCurrentMiles.Text = "" Then
-                            newConn.Parameters.Add(New SqlParameter("@Current_Miles", SqlDbType.Int)).Value = 0
+                            newCommand.Parameters.Add(New SqlParameter("@Current_Miles", SqlDbType.Int)).Value = 0
                         Else
-                            newConn.Parameters.Add(New SqlParameter("@Current_Miles", SqlDbType.Int)).Value = CInt(tbCurrentMiles.Text)
+                            newCommand.Parameters.Add(New SqlParameter("@Current_Miles", SqlDbType.Int)).Value = CInt(tbCurrentMiles.Text)
                         End If
 
                         If tbLast_Service_Miles.Text = "" Then
-                            newConn.Parameters.Add(New SqlParameter("@Last_Service_Miles", SqlDbType.Int)).Value = 0
+                            newCommand.Parameters.Add(New SqlParameter("@Last_Service_Miles", SqlDbType.Int)).Value = 0
                         Else
-                            newConn.Parameters.Add(New SqlParameter("@Last_Service_Miles", SqlDbType.Int)).Value = CInt(tbLast_Service_Miles.Text)
+                            newCommand.Parameters.Add(New SqlParameter("@Last_Service_Miles", SqlDbType.Int)).Value = CInt(tbLast_Service_Miles.Text)
                         End If
 
                         If tbLast_Trans_Service_Miles.Text = "" Then
-                            newConn.Parameters.Add(New SqlParameter("@Last_Trans_Service_Miles", SqlDbType.Int)).Value = 0
+                            newCommand.Parameters.Add(New SqlParameter("@Last_Trans_Service_Miles", SqlDbType.Int)).Value = 0
                         Else
-                            newConn.Parameters.Add(New SqlParameter("@Last_Trans_Service_Miles", SqlDbType.Int)).Value = CInt(tbLast_Trans_Service_Miles.Text)
+                            newCommand.Parameters.Add(New SqlParameter("@Last_Trans_Service_Miles", SqlDbType.Int)).Value = CInt(tbLast_Trans_Service_Miles.Text)
                         End If
 
-                        newConn.Parameters.Add(New SqlParameter("@Last_Service_Date", SqlDbType.Date)).Value = tbLast_Service_Date.DateTime.Date
+                        newCommand.Parameters.Add(New SqlParameter("@Last_Service_Date", SqlDbType.Date)).Value = tbLast_Service_Date.DateTime.Date
                         ' The Date column is stamped with the day of this save on both insert and
                         ' update.
-                        newConn.Parameters.Add(New SqlParameter("@Date", SqlDbType.Date)).Value = Now.Date
+                        newCommand.Parameters.Add(New SqlParameter("@Date", SqlDbType.Date)).Value = Now.Date
 
                         ' Only the UPDATE text refers to @ID. The INSERT lets the database assign
                         ' the ID.
                         If rbUpdateEquipment.IsChecked = True Then
-                            newConn.Parameters.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = lbID1.Content
+                            newCommand.Parameters.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = lbID1.Content
                         End If
 
                         ' An update whose number and ID match no row writes nothing. The form then
                         ' keeps its values instead of being cleared as if they were saved.
-                        If newConn.ExecuteNonQuery() = 0 Then
+                        If newCommand.ExecuteNonQuery() = 0 Then
                             MsgBox("No equipment item matches this number and ID. Nothing was saved.", MsgBoxStyle.Exclamation)
                             Exit Sub
                         End If
@@ -246,10 +246,10 @@ Partial Public Class MainWindow
 
                     sqlQuery = "Delete From EquipmentList where EquipmentNumber = @EquipmentNumber and ID = @ID"
 
-                    Using newConn = New SqlCommand(sqlQuery, conn)
-                        newConn.Parameters.Add(New SqlParameter("@EquipmentNumber", SqlDbType.Int)).Value = tbEQ_Number.Text
-                        newConn.Parameters.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = lbID1.Content
-                        If newConn.ExecuteNonQuery() = 0 Then
+                    Using newCommand = New SqlCommand(sqlQuery, conn)
+                        newCommand.Parameters.Add(New SqlParameter("@EquipmentNumber", SqlDbType.Int)).Value = tbEQ_Number.Text
+                        newCommand.Parameters.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = lbID1.Content
+                        If newCommand.ExecuteNonQuery() = 0 Then
                             MsgBox("No equipment item matches this number and ID. Nothing was deleted.", MsgBoxStyle.Exclamation)
                             Exit Sub
                         End If

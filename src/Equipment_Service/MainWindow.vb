@@ -279,11 +279,11 @@ Partial Public Class MainWindow
                                 ' days gives 100 / 90 = 1.11.
                                 Dim DecDaySince As Double = ((DateDiff(DateInterval.Day, Date.Now, Date.Now.AddDays(CDbl(row("Service_Days")))) - DecDayService) / CInt(row("Service_Days")))
 
-                                Dim UpdateSerial As String = "UPDATE EquipmentList SET EquipmentPercent = @EquipmentPercent,
+                                Dim UpdateSQL As String = "UPDATE EquipmentList SET EquipmentPercent = @EquipmentPercent,
                                                          TransPercent = @TransPercent,
                                                          DayPercent = @DayPercent
                                                          Where ID = @ID"
-                                Using command2 As New SqlCommand(UpdateSerial, ConnectionR)
+                                Using command2 As New SqlCommand(UpdateSQL, ConnectionR)
                                     command2.Parameters.AddWithValue("@ID", row("ID"))
 
                                     ' The ratio above is already computed when the interval is 0.
@@ -450,7 +450,7 @@ Partial Public Class MainWindow
         End Try
     End Sub
 
-    Private Sub grid_AutoGeneratingColumn_1(ByVal sender As Object, ByVal e As AutoGeneratingColumnEventArgs) Handles DG2.AutoGeneratingColumn
+    Private Sub DG2_AutoGeneratingColumn(ByVal sender As Object, ByVal e As AutoGeneratingColumnEventArgs) Handles DG2.AutoGeneratingColumn
         If e.Column.FieldName = "EquipmentPercent" Then
             ' The stored values are fractions, so "p" shows 0.5 as 50 percent.
             e.Column.EditSettings = New DevExpress.Xpf.Editors.Settings.TextEditSettings With {.DisplayFormat = "p"}
@@ -482,8 +482,8 @@ Partial Public Class MainWindow
                             ' One UPDATE per unit with no transaction. If an error occurs midway,
                             ' the log rows of earlier units are already changed.
                             For Each row As DataRow In table.Rows
-                                Dim UpdateSerial As String = "UPDATE ServiceLog SET Groups = @Groups Where EquipmentNumber = @EquipmentNumber"
-                                Using command2 As New SqlCommand(UpdateSerial, ConnectionR)
+                                Dim UpdateSQL As String = "UPDATE ServiceLog SET Groups = @Groups Where EquipmentNumber = @EquipmentNumber"
+                                Using command2 As New SqlCommand(UpdateSQL, ConnectionR)
                                     command2.Parameters.AddWithValue("@EquipmentNumber", row("EquipmentNumber"))
                                     ' Copies the unit's current Groups onto all of its ServiceLog
                                     ' rows, matched by EquipmentNumber. A null Groups writes NULL.
