@@ -14,9 +14,8 @@ Public Class About
     ''' </summary>
     Private Sub Label_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs)
 
-        Dim sProcess As String = "https://www.vendor-software.example/"
         ' Process.Start hands the URL to the default browser.
-        Process.Start(sProcess)
+        Process.Start("https://www.vendor-software.example/")
 
     End Sub
 

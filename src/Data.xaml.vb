@@ -111,7 +111,6 @@ Partial Public Class Data
 
     Private Sub ExportData()
         Dim name As String
-        Dim defaultName As String = "test.csv"
 
 
         Dim dialog As New SaveFileDialog With {.Filter = "CSV File|*.csv|Excel 2005 and up|*.xlsx|Excel 97-2003|*.xls|RTF File|*.rtf|HTML File|*.html|PDF File|*.pdf", .Title = "Export data to File"}

@@ -6,7 +6,6 @@ Imports System.Windows
 ''' and Create Database builds and seeds the EquipmentService database from the entered fields.
 ''' </summary>
 Public Class SQL_Connection
-    Private ConnectionString As String = ""
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         ' Puts the caret in the first field so typing can start at once.

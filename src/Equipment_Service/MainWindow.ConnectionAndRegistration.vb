@@ -53,7 +53,7 @@ Partial Public Class MainWindow
             If NewSQLConnection.ShowDialog = True Then
                 Dim Builder As New SqlConnectionStringBuilder With {.DataSource = NewSQLConnection.tbDataSource.Text, .NetworkLibrary = "DBMSSOCN",
                     .InitialCatalog = "EquipmentService", .UserID = NewSQLConnection.tbUserID.Text, .Password = NewSQLConnection.tbPassword.Password}
-                Using TextWriter As New StreamWriter(IO.Path.Combine(HSCommonApplicationDataPath, Convert.ToString(SQLConnectionFile)))
+                Using TextWriter As New StreamWriter(IO.Path.Combine(HSCommonApplicationDataPath, SQLConnectionFile))
                     TextWriter.Write(TripleDESEncrypt(Builder.ConnectionString, EncryptKey))
                 End Using
                 Settings1.SQLDataPath = Builder.ConnectionString

@@ -423,20 +423,18 @@ Partial Public Class MainWindow
             Exit Sub
         End If
 
-        Dim CmdString1 As String = ""
         Dim DateRangeWindow As New DateRangeWindow
         ' Both dates default to today, so the editor opens on today's entries unless the range is
         ' changed.
         DateRangeWindow.tbStartDate.EditValue = Now.Date
         DateRangeWindow.tbEndDate.EditValue = Now.Date
         If DateRangeWindow.ShowDialog = True Then
-            CmdString1 = "SELECT * FROM ServiceLog where DateStamp >= @StartDate and DateStamp <= @EndDate order by EquipmentNumber"
             Dim ServiceLogWindow As New Data
             ServiceLogWindow.CmdParameters = {New SqlParameter("@StartDate", SqlDbType.Date) With {.Value = DateRangeWindow.tbStartDate.DateTime.Date},
                                               New SqlParameter("@EndDate", SqlDbType.Date) With {.Value = DateRangeWindow.tbEndDate.DateTime.Date}}
             ServiceLogWindow.Title = "Service Log"
             ServiceLogWindow.TableName = "ServiceLog"
-            ServiceLogWindow.CmdString1 = CmdString1
+            ServiceLogWindow.CmdString1 = "SELECT * FROM ServiceLog where DateStamp >= @StartDate and DateStamp <= @EndDate order by EquipmentNumber"
             If ServiceLogWindow.ShowDialog = True Then
                 Using connection As New SqlConnection(Settings1.SQLDataPath)
                 End Using

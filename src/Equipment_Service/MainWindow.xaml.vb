@@ -57,8 +57,8 @@ Partial Public Class MainWindow
                 Me.Title = "HS Equipment Service (Unregistered Max Items = 10 + 3000 Service Logs)"
             End If
 
-            If File.Exists(System.IO.Path.Combine(HSCommonApplicationDataPath, Convert.ToString(SQLConnectionFile))) Then
-                Using sReader As StreamReader = New StreamReader(System.IO.Path.Combine(HSCommonApplicationDataPath, Convert.ToString(SQLConnectionFile)))     'Read encrypted data from file on hard drive
+            If File.Exists(System.IO.Path.Combine(HSCommonApplicationDataPath, SQLConnectionFile)) Then
+                Using sReader As StreamReader = New StreamReader(System.IO.Path.Combine(HSCommonApplicationDataPath, SQLConnectionFile))     'Read encrypted data from file on hard drive
                     Settings1.SQLDataPath = TripleDESDecrypt(sReader.ReadToEnd, EncryptKey, "MD5", "RC2")
                 End Using
             End If
